@@ -1264,7 +1264,7 @@ Public Class Inventory_RequestDocument
         End If
     End Function
 
-    Public Function CreateNewDocument(ByVal templateID As Integer, ByVal templateShopID As Integer, ByVal resultText As String) As Boolean
+    Public Function CreateNewDocument(ByVal templateID As Integer, ByVal templateShopID As Integer, ByRef resultText As String) As Boolean
         If objInv.NewRequestDocumentFromTemplate(DocumentTypeID, ddlInv.SelectedValue, 1, Date.Now.Date, templateID, templateShopID, False, docData, resultText) Then
             hdfDocumentID.Value = docData.DocumentID()
             hdfDocumentShopID.Value = docData.DocumentShopID()
