@@ -2,10 +2,15 @@ Imports System.Text.RegularExpressions
 Imports Xunit
 
 Public Class RequestDocumentTests
+    Implements IDisposable
     Private ReadOnly site As New Site
     Private Const Staff1Query As String = "&LangID=1&StaffID=1&StaffRoleID=1&DocumentTypeID=17&InvenID=1&headHQOrBranch=0"
 
     Public Sub New()
+        Db.Reset()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
         Db.Reset()
     End Sub
 
@@ -54,6 +59,8 @@ Public Class RequestDocumentTests
         Assert.Equal("สร้างเอกสาร", Site.Inner(page, "btnCreateDocument"))
         Assert.Equal({"2=Branch Siam", "3=Branch Silom"}, Site.Options(page, "ddlInv"))
         Assert.Equal({"1=HQ"}, Site.Options(page, "ddlToInv"))
+        Assert.Contains("12=ธันวาคม", Site.Options(page, "RdoDues_DdlMonth"))
+        Assert.Contains(Now.Year & "=" & (Now.Year + 543), Site.Options(page, "RdoDues_DdlYear"))
     End Sub
 
     <Fact>

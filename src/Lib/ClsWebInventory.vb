@@ -135,7 +135,8 @@ Namespace ClsWebInventory
             End Function
 
             Public Shared Function Month(ByVal langID As Integer) As List(Of DropDownListDate_Data)
-                Dim names As String() = New CultureInfo(If(langID = 2, "th-TH", "en-US")).DateTimeFormat.MonthNames
+                Dim names As String() = CultureInfo.InvariantCulture.DateTimeFormat.MonthNames
+                If langID = 2 Then names = {"มกราคม", "กุมภาพันธ์", "มีนาคม", "เมษายน", "พฤษภาคม", "มิถุนายน", "กรกฎาคม", "สิงหาคม", "กันยายน", "ตุลาคม", "พฤศจิกายน", "ธันวาคม"}
                 Dim result As List(Of DropDownListDate_Data) = NoDate()
                 For m As Integer = 1 To 12
                     result.Add(New DropDownListDate_Data With {.Value = m, .Text = names(m - 1)})

@@ -17,7 +17,7 @@ Namespace POSMySQL.POSControl
             builder.UserID = settings("DBUser")
             builder.Password = settings("DBPassword")
             builder.CharacterSet = "utf8mb4"
-            builder.SslMode = MySqlSslMode.None
+            builder.SslMode = MySqlSslMode.Disabled
             Dim objCnn As New MySqlConnection(builder.ConnectionString)
             objCnn.Open()
             Return objCnn
