@@ -1,5 +1,5 @@
-<%@ Page Language="C#" Inherits="stubs_SignIn" %>
 <%-- Stand-in for the program's sign-in service: signs a staff member in with forms authentication. --%>
+<%@ Page Language="C#" Inherits="stubs_SignIn" %>
 <!DOCTYPE html>
 <html>
 <head><meta charset="utf-8" /><title>Sign in (stand-in)</title></head>
