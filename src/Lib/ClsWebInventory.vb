@@ -78,7 +78,7 @@ Namespace ClsWebInventory
 
         Public Shared Function GetPropertyValue(ByVal objDB As CDBUtil, ByVal objCnn As MySqlConnection) As PropertyValue_Data
             Dim data As New PropertyValue_Data
-            Dim value As Object = objDB.GetValue(objCnn, "SELECT PropertyValue FROM programproperty WHERE PropertyName = 'PrintDefaultCystalOrPrintOtherCystal'")
+            Dim value As Object = objDB.ProgramProperty(objCnn, "PrintDefaultCystalOrPrintOtherCystal")
             If IsNumeric(value) Then data.PrintDefaultCystalOrPrintOtherCystal = CInt(value)
             Return data
         End Function

@@ -43,6 +43,11 @@ Namespace POSMySQL.POSControl
             Return table
         End Function
 
+        'The program's setting of that name; Nothing where there is none
+        Friend Function ProgramProperty(ByVal objCnn As MySqlConnection, ByVal name As String) As Object
+            Return GetValue(objCnn, "SELECT PropertyValue FROM programproperty WHERE PropertyName = @p0", name)
+        End Function
+
         'Values go in as @p0, @p1, ... in the order they are given
         Private Function NewCommand(ByVal objCnn As MySqlConnection, ByVal sql As String, ByVal values() As Object) As MySqlCommand
             Dim cmd As New MySqlCommand(sql, objCnn)
@@ -62,8 +67,8 @@ Namespace POSMySQL.POSControl
 
         'Fills the number formats from the program's settings
         Public Sub FormatParam(ByRef formatObject As FormatClass, ByVal langID As Integer, ByVal objCnn As MySqlConnection)
-            Dim value As Object = New CDBUtil().GetValue(objCnn, "SELECT PropertyValue FROM programproperty WHERE PropertyName = 'MaterialQtyFormat'")
-            If Not IsDBNull(value) AndAlso Not value Is Nothing Then formatObject.MaterialQtyFormat = CStr(value)
+            Dim value As Object = New CDBUtil().ProgramProperty(objCnn, "MaterialQtyFormat")
+            If Not value Is Nothing Then formatObject.MaterialQtyFormat = CStr(value)
         End Sub
 
     End Class

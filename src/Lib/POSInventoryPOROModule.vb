@@ -94,7 +94,7 @@ Namespace POSInventoryPOROModule
         End Property
 
         Private Function ProgramProperty(ByVal name As String) As Integer
-            Dim value As Object = objDB.GetValue(objCnn, "SELECT PropertyValue FROM programproperty WHERE PropertyName = @p0", name)
+            Dim value As Object = objDB.ProgramProperty(objCnn, name)
             If IsNumeric(value) Then Return CInt(value)
             Return 0
         End Function
