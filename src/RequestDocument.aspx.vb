@@ -179,7 +179,7 @@ Public Class Inventory_RequestDocument
 
 
                         If Shops.PingHost(IPServer) = True Then
-                            objCnnHQ = objDBHQ.EstablishConnection
+                            objCnnHQ = objDBHQ.EstablishConnection(IPServer, DBName)
                             objInv = New POSInventoryPOROModule.POSInventoryPOROModule(objDBHQ, objCnnHQ, staffID, InvId, langID)
                             checkConHQ = True
                         Else
@@ -229,6 +229,7 @@ Public Class Inventory_RequestDocument
                             btnCreateDocumentfromTemplate.Disabled = True
                         End If
                     Catch ex As Exception
+                        objInv = New POSInventoryPOROModule.POSInventoryPOROModule(objDB, objCnn, staffID, InvId, langID)
                         If Not Page.IsPostBack Then
                             ShowYear(0)
                             RdoDocs_DdlYear.SelectedValue = Now.Year
@@ -263,7 +264,6 @@ Public Class Inventory_RequestDocument
 
                         msgResponse.Text = msgCheckHQ
                         checkConHQ = False
-                        objInv = New POSInventoryPOROModule.POSInventoryPOROModule(objDB, objCnn, staffID, InvId, langID)
                         btnCreateDocument.Disabled = True
                         btnSeachDocument.Disabled = True
                         btnSave.Disabled = True
@@ -653,11 +653,11 @@ Public Class Inventory_RequestDocument
                         tr1JavaScript.Append("<td style=""text-align:center;""><input type=""checkbox"" id=""cb" & i & """ class=""chks_12"" name=""chk"" value=""" & objDocData.DocDetailList(i).DocDetailID & """></td>")
 
                         If objDocData.DocumentStatus = 1 Then
-                            tr1JavaScript.Append("<td style=""text-align:left;""><a href=""RequestDocument.aspx?Action=3&ModeEdit=1&DocDetailID=" & objDocData.DocDetailList(i).DocDetailID & "&DocumentID=" & hdfDocumentID.Value & "&DocumentShopID=" & hdfDocumentShopID.Value & pms_url & """>" & objDocData.DocDetailList(i).MaterialCode & "</a></td>")
+                            tr1JavaScript.Append("<td style=""text-align:left;""><a href=""RequestDocument.aspx?Action=3&ModeEdit=1&DocDetailID=" & objDocData.DocDetailList(i).DocDetailID & "&DocumentID=" & hdfDocumentID.Value & "&DocumentShopID=" & hdfDocumentShopID.Value & pms_url & """>" & Server.HtmlEncode(objDocData.DocDetailList(i).MaterialCode) & "</a></td>")
                         Else
-                            tr1JavaScript.Append("<td style=""text-align:left;"">" & objDocData.DocDetailList(i).MaterialCode & "</td>")
+                            tr1JavaScript.Append("<td style=""text-align:left;"">" & Server.HtmlEncode(objDocData.DocDetailList(i).MaterialCode) & "</td>")
                         End If
-                        tr1JavaScript.Append(" <td style=""text-align:left;"">" & objDocData.DocDetailList(i).MaterialName & "</td>")
+                        tr1JavaScript.Append(" <td style=""text-align:left;"">" & Server.HtmlEncode(objDocData.DocDetailList(i).MaterialName) & "</td>")
                         tr1JavaScript.Append("<td style=""text-align:center;"">" & objDocData.DocDetailList(i).Amount.ToString(formatObject.MaterialQtyFormat, InvC) & "</td>")
                         tr1JavaScript.Append("<td style=""text-align:left;"">" & objDocData.DocDetailList(i).UnitName & "</td>")
                         tr1JavaScript.Append("<td></td>")
@@ -678,12 +678,12 @@ Public Class Inventory_RequestDocument
 
 
                         If objDocData.DocumentStatus = 1 Then
-                            tr2JavaScript.Append("<td style=""text-align:left;""><a href=""RequestDocument.aspx?Action=3&ModeEdit=1&DocDetailID=" & objDocData.DocDetailList(i).DocDetailID & "&DocumentID=" & hdfDocumentID.Value & "&DocumentShopID=" & hdfDocumentShopID.Value & pms_url & """>" & objDocData.DocDetailList(i).MaterialCode & "</a></td>")
+                            tr2JavaScript.Append("<td style=""text-align:left;""><a href=""RequestDocument.aspx?Action=3&ModeEdit=1&DocDetailID=" & objDocData.DocDetailList(i).DocDetailID & "&DocumentID=" & hdfDocumentID.Value & "&DocumentShopID=" & hdfDocumentShopID.Value & pms_url & """>" & Server.HtmlEncode(objDocData.DocDetailList(i).MaterialCode) & "</a></td>")
                         Else
-                            tr2JavaScript.Append("<td style=""text-align:left;"">" & objDocData.DocDetailList(i).MaterialCode & "</td>")
+                            tr2JavaScript.Append("<td style=""text-align:left;"">" & Server.HtmlEncode(objDocData.DocDetailList(i).MaterialCode) & "</td>")
                         End If
 
-                        tr2JavaScript.Append(" <td style=""text-align:left;"">" & objDocData.DocDetailList(i).MaterialName & "</td>")
+                        tr2JavaScript.Append(" <td style=""text-align:left;"">" & Server.HtmlEncode(objDocData.DocDetailList(i).MaterialName) & "</td>")
                         tr2JavaScript.Append("<td style=""text-align:center;"">" & objDocData.DocDetailList(i).Amount.ToString(formatObject.MaterialQtyFormat, InvC) & "</td>")
                         tr2JavaScript.Append("<td style=""text-align:left;"">" & objDocData.DocDetailList(i).UnitName & "</td>")
                         tr2JavaScript.Append("<td></td>")
@@ -730,7 +730,7 @@ Public Class Inventory_RequestDocument
                 btnSaveMaterial.Disabled = False
                 Me.txtCode.Text = initailMaterialCode
                 Me.txtAmount.Text = initailAmount.ToString(formatObject.MaterialQtyFormat, InvC)
-                lbMaterialName.Text = searchResult(0).MaterialName
+                lbMaterialName.Text = Server.HtmlEncode(searchResult(0).MaterialName)
                 lbMaterialName.ForeColor = Drawing.Color.Black
                 UnitName(docData, FocusControl.Price, editDocDetailID, searchResult(0).MaterialID, initailUnitID, Request.QueryString("DocumentShopID"))
 
@@ -753,7 +753,7 @@ Public Class Inventory_RequestDocument
             If searchResult.Count > 0 Then
                 btnSaveMaterial.Disabled = False
                 Me.txtCode.Text = Request.QueryString("MaterialCode")
-                lbMaterialName.Text = searchResult(0).MaterialName
+                lbMaterialName.Text = Server.HtmlEncode(searchResult(0).MaterialName)
                 lbMaterialName.ForeColor = Drawing.Color.Black
                 Me.txtAmount.Text = searchResult(0).AddAmount.ToString(formatObject.MaterialQtyFormat, InvC)
                 UnitName(docData, FocusControl.Code, editDocDetailID, searchResult(0).MaterialID, -1, Request.QueryString("DocumentShopID"))
@@ -1113,7 +1113,7 @@ Public Class Inventory_RequestDocument
                 Dim searchResult As List(Of ListMaterialDetail_Data) = SearchMaterialByCodeAndName(docData, Me.txtCode.Text, resultText)
                 If searchResult.Count > 0 Then
                     btnSaveMaterial.Disabled = False
-                    lbMaterialName.Text = searchResult(0).MaterialName
+                    lbMaterialName.Text = Server.HtmlEncode(searchResult(0).MaterialName)
                     lbMaterialName.ForeColor = Drawing.Color.Black
                     Me.txtAmount.Text = searchResult(0).AddAmount.ToString(formatObject.MaterialQtyFormat, InvC)
                     UnitName(docData, FocusControl.Code, -1, searchResult(0).MaterialID, -1, Request.QueryString("DocumentShopID"))
@@ -1158,7 +1158,7 @@ Public Class Inventory_RequestDocument
                 Dim searchResult As List(Of ListMaterialDetail_Data) = SearchMaterialByCodeAndName(docData, materialCodeInControl, resultText)
                 If searchResult.Count > 0 Then
                     btnSaveMaterial.Disabled = False
-                    lbMaterialName.Text = searchResult(0).MaterialName
+                    lbMaterialName.Text = Server.HtmlEncode(searchResult(0).MaterialName)
                     lbMaterialName.ForeColor = Drawing.Color.Black
                     Me.txtAmount.Text = amountInControl.ToString(formatObject.MaterialQtyFormat, InvC)
                     UnitName(docData, focusControls, -1, searchResult(0).MaterialID, ddlUnit.SelectedValue, Request.QueryString("DocumentShopID"))
@@ -1275,11 +1275,11 @@ Public Class Inventory_RequestDocument
     End Function
 
     Public Function SaveDocument(ByRef resultText As String) As Boolean
-        Dim docDate As New DateTime(RdoDocs_DdlYear.SelectedValue, RdoDocs_DdlMonth.SelectedValue, RdoDocs_DdlDay.SelectedValue)
+        Dim docDate As New DateTime(RdoDocs_DdlYear.SelectedValue, RdoDocs_DdlMonth.SelectedValue, Math.Min(CInt(RdoDocs_DdlDay.SelectedValue), Date.DaysInMonth(RdoDocs_DdlYear.SelectedValue, RdoDocs_DdlMonth.SelectedValue)))
 
         Dim dueDate As DateTime
         If RdoDues_DdlDay.SelectedValue > -1 And RdoDues_DdlMonth.SelectedValue > -1 And RdoDues_DdlYear.SelectedValue > -1 Then
-            dueDate = New DateTime(RdoDues_DdlYear.SelectedValue, RdoDues_DdlMonth.SelectedValue, RdoDues_DdlDay.SelectedValue)
+            dueDate = New DateTime(RdoDues_DdlYear.SelectedValue, RdoDues_DdlMonth.SelectedValue, Math.Min(CInt(RdoDues_DdlDay.SelectedValue), Date.DaysInMonth(RdoDues_DdlYear.SelectedValue, RdoDues_DdlMonth.SelectedValue)))
         Else
             dueDate = Nothing
         End If
@@ -1471,7 +1471,7 @@ Public Class Inventory_RequestDocument
             End If
 
         Catch ex As Exception
-
+            msgResponse.Text = ex.Message
         End Try
     End Sub
 
@@ -1503,7 +1503,7 @@ Public Class Inventory_RequestDocument
             Else
                 If docData.DocDetailList.Count > 0 Then
                     If ApproveDocument(docData, resultText) = False Then
-                        ClientScript.RegisterStartupScript(Me.GetType(), "myalert", "alert('" & resultText & "');", True)
+                        ClientScript.RegisterStartupScript(Me.GetType(), "myalert", "alert('" & HttpUtility.JavaScriptStringEncode(resultText) & "');", True)
                     Else
                         Response.Redirect("RequestDocument.aspx?Action=2&DocumentID=" & hdfDocumentID.Value & "&DocumentShopID=" & hdfDocumentShopID.Value & pms_url)
                     End If
@@ -1575,7 +1575,7 @@ Public Class Inventory_RequestDocument
         If checkConHQ = False Then Exit Sub
 
         Dim script As String = ""
-        script = "window.open('SearchMaterials.aspx?Action=" & Request.QueryString("Action") & "&RequestFormID=RequestDocument&DocumentID=" & hdfDocumentID.Value & "&DocumentShopID=" & hdfDocumentShopID.Value & pms_url & "','_blank','location=1,status=1,scrollbars=1,width=980,height=600')"
+        script = "window.open('SearchMaterials.aspx?Action=" & Server.UrlEncode(Request.QueryString("Action")) & "&RequestFormID=RequestDocument&DocumentID=" & hdfDocumentID.Value & "&DocumentShopID=" & hdfDocumentShopID.Value & pms_url & "','_blank','location=1,status=1,scrollbars=1,width=980,height=600')"
         Page.ClientScript.RegisterStartupScript(Me.GetType(), "KEY", script, True)
     End Sub
 

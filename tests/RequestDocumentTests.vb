@@ -126,6 +126,10 @@ Public Class RequestDocumentTests
         'the "--" due date saves none
         SaveNewDocument(url, "RdoDues_DdlDay", "-1", "RdoDues_DdlMonth", "-1", "RdoDues_DdlYear", "-1")
         Assert.Equal(1L, Db.Value("SELECT COUNT(*) FROM document WHERE DueDate IS NULL AND DocumentStatus = 1"))
+
+        'a day past the end of the month saves the month's last day
+        SaveNewDocument(url, "RdoDues_DdlDay", "31", "RdoDues_DdlMonth", "4", "RdoDues_DdlYear", Now.Year + 1)
+        Assert.Equal(New Date(Now.Year + 1, 4, 30), CDate(Db.Value("SELECT DueDate FROM document ORDER BY DocumentID DESC LIMIT 1")))
     End Sub
 
     <Fact>
@@ -155,6 +159,11 @@ Public Class RequestDocumentTests
         page = Site.Text(site.PostBack(saved, page, "txtCode", "txtCode", "X999"))
         Assert.Equal("No Data", Site.Inner(page, "lbMaterialName"))
         Assert.Contains("disabled=", Site.Tag(page, "btnSaveMaterial"))
+
+        'a name is shown as it is stored
+        Db.Value("INSERT INTO materials VALUES (4, 'M004', 'Rye <fine>', 1); INSERT INTO materialunit VALUES (4, 1, 1, 40)")
+        AddLine(saved, "M004", "1")
+        Assert.Contains("Rye &lt;fine&gt;</td>", site.Open(saved))
     End Sub
 
     <Fact>
@@ -249,6 +258,11 @@ Public Class RequestDocumentTests
         Db.Value("UPDATE programproperty SET PropertyValue = '0' WHERE PropertyName = 'PrintDefaultCystalOrPrintOtherCystal'")
         page = site.Open(saved)
         Assert.Equal("Report/CRReportTransferDocument.aspx?viewRPT=1&" & doc & "&selInvID=1&selToInvID=2" & Staff1Query, opens("btnPrint"))
+
+        'the action of the address goes on encoded
+        saved = saved.Replace("Action=2", "Action=2'")
+        page = site.Open(saved)
+        Assert.StartsWith("SearchMaterials.aspx?Action=2%27&", opens("btnSearchMaterial"))
     End Sub
 
     <Fact>
@@ -282,5 +296,9 @@ Public Class RequestDocumentTests
         For Each button As String In {"btnCreateDocument", "btnCreateDocumentfromTemplate", "btnSeachDocument", "btnSave", "btnAppove", "btnCancelDocment", "btnPrint"}
             Assert.Contains("disabled=", Site.Tag(page, button))
         Next
+
+        'HQ is the database that the connection names
+        Db.Value("UPDATE ipconnection SET IPConnection = '127.0.0.1', DatabaseName = 'nohq'")
+        Assert.Equal("HQ cannot be reached, please try again later.", Site.Inner(site.Open(url), "msgResponse"))
     End Sub
 End Class

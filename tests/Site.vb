@@ -112,6 +112,6 @@ Public Module Db
 
     'No documents, and the sample settings
     Public Sub Reset()
-        Value("DELETE FROM docdetail; DELETE FROM document; UPDATE programproperty SET PropertyValue = '1' WHERE PropertyName = 'PrintDefaultCystalOrPrintOtherCystal'; UPDATE ipconnection SET IPConnection = '127.0.0.1'")
+        Value("DELETE FROM docdetail; DELETE FROM document; UPDATE programproperty SET PropertyValue = '1' WHERE PropertyName = 'PrintDefaultCystalOrPrintOtherCystal'; UPDATE ipconnection SET IPConnection = '127.0.0.1', DatabaseName = 'inventory'; DELETE FROM materials WHERE MaterialID > 3; DELETE FROM materialunit WHERE MaterialID > 3")
     End Sub
 End Module

@@ -7,12 +7,12 @@ Namespace POSMySQL.POSControl
 
     Public Class CDBUtil
 
-        'An open connection to the database that web.config names
-        Public Function EstablishConnection() As MySqlConnection
+        'An open connection to the database that web.config names, or to the server and database given
+        Public Function EstablishConnection(Optional ByVal server As String = Nothing, Optional ByVal database As String = Nothing) As MySqlConnection
             Dim settings As NameValueCollection = ConfigurationManager.AppSettings
             Dim builder As New MySqlConnectionStringBuilder
-            builder.Server = settings("DBServer")
-            builder.Database = settings("DBName")
+            builder.Server = If(server, settings("DBServer"))
+            builder.Database = If(database, settings("DBName"))
             If IsNumeric(settings("DBPort")) Then builder.Port = CUInt(settings("DBPort"))
             builder.UserID = settings("DBUser")
             builder.Password = settings("DBPassword")
