@@ -428,7 +428,6 @@ Public Class Inventory_RequestDocument
     Sub SetLanguage()
         Try
             Dim aFileName, appPath As String
-            Dim i As Integer = 0
             aFileName = "Language02.xml"
             appPath = Request.PhysicalApplicationPath
             appPath &= "\Resources\"
@@ -485,11 +484,7 @@ Public Class Inventory_RequestDocument
     End Sub
 
     Public Sub ShowReport(ByVal objDocData As Document_Data, ByVal actionBy As FocusControl)
-        Dim htmlDocDetail_NoneApprove As String = ""
-        Dim htmlDocDetail_Approved As String = ""
-        Dim htmlFooter As String = ""
         Dim resultText As String = ""
-        Dim scriptAlert As String = ""
         Dim rowStyle As Integer = 0
 
         'edit materail varaible
@@ -1062,8 +1057,6 @@ Public Class Inventory_RequestDocument
     Sub UnitName(ByVal docData As Document_Data, ByVal actionby As FocusControl, ByVal editDocDetailID As Integer, ByVal materialID As Integer, ByVal selUnitID As Integer, ByVal ShopID As Integer)
         Dim materialUnitList As New List(Of MaterialUnitForDocDetail_Data)
         Dim listUnit As ListItem
-        Dim resultText As String = ""
-        Dim script As String = ""
         ddlUnit.Items.Clear()
         Dim defaultUnitID As Integer = 0
         Dim defaultPrice As Decimal = 0
@@ -1447,9 +1440,6 @@ Public Class Inventory_RequestDocument
             Dim resultText As String = ""
 
             Dim amount As Decimal = 0
-            Dim vat As Decimal = 0
-            Dim discount As Decimal = 0
-            Dim cost As Decimal = 0
 
             If IsNumeric(txtAmount.Text) = True Then
                 amount = CDec(txtAmount.Text)
