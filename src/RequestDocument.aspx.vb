@@ -163,9 +163,7 @@ Public Class Inventory_RequestDocument
 
             'Start Connect HQ or Branch
             If headHQOrBranch = 1 Then
-                Dim IPConData As List(Of IPConnection_Data)
-                IPConData = New List(Of IPConnection_Data)
-                IPConData = Shops.GetIPConnection(objDB, objCnn, 1, resultText)
+                Dim IPConData As List(Of IPConnection_Data) = Shops.GetIPConnection(objDB, objCnn, 1, resultText)
                 onlineMode = Documents.CheckRequestOnlineMode(objDB, objCnn, 17)
                 If onlineMode = 1 Then
                     DBName = IPConData(0).DatabaseName
