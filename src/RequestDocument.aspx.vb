@@ -1257,8 +1257,8 @@ Public Class Inventory_RequestDocument
 
     Public Function CreateNewDocument(ByVal templateID As Integer, ByVal templateShopID As Integer, ByRef resultText As String) As Boolean
         If objInv.NewRequestDocumentFromTemplate(DocumentTypeID, ddlInv.SelectedValue, 1, Date.Now.Date, templateID, templateShopID, False, docData, resultText) Then
-            hdfDocumentID.Value = docData.DocumentID()
-            hdfDocumentShopID.Value = docData.DocumentShopID()
+            hdfDocumentID.Value = docData.DocumentID
+            hdfDocumentShopID.Value = docData.DocumentShopID
             Return True
         Else
             Return False
@@ -1278,24 +1278,24 @@ Public Class Inventory_RequestDocument
         Dim note As String = txtNote.Text.Replace("'", "").Replace("=", "")
         Dim docref As String = txtInvoice.Text.Replace("'", "").Replace("=", "")
         If objInv.SaveTransferOrRequestDocumentDataIntoDB(docData, ddlInv.SelectedValue, ddlToInv.SelectedValue, docDate, note, dueDate, docref, resultText) Then
-            hdfDocumentID.Value = docData.DocumentID()
-            hdfDocumentShopID.Value = docData.DocumentShopID()
+            hdfDocumentID.Value = docData.DocumentID
+            hdfDocumentShopID.Value = docData.DocumentShopID
             Return True
         Else
-            hdfDocumentID.Value = docData.DocumentID()
-            hdfDocumentShopID.Value = docData.DocumentShopID()
+            hdfDocumentID.Value = docData.DocumentID
+            hdfDocumentShopID.Value = docData.DocumentShopID
             Return False
         End If
     End Function
 
     Public Function CancelDocment(ByRef docData As Document_Data, ByRef resultText As String) As Boolean
         If objInv.CancelDocument(docData, resultText) Then
-            hdfDocumentID.Value = docData.DocumentID()
-            hdfDocumentShopID.Value = docData.DocumentShopID()
+            hdfDocumentID.Value = docData.DocumentID
+            hdfDocumentShopID.Value = docData.DocumentShopID
             Return True
         Else
-            hdfDocumentID.Value = docData.DocumentID()
-            hdfDocumentShopID.Value = docData.DocumentShopID()
+            hdfDocumentID.Value = docData.DocumentID
+            hdfDocumentShopID.Value = docData.DocumentShopID
             Return False
         End If
     End Function
