@@ -594,9 +594,9 @@ Public Class Inventory_RequestDocument
 
         chk.InnerHtml = " <input type=""checkbox"" id=""chks_11"" type=""checkbox"" class=""chks_11"">"
 
-        Dim tr1JavaScript As New System.Text.StringBuilder
-        Dim tr2JavaScript As New System.Text.StringBuilder
-        Dim tfJavaScript As New System.Text.StringBuilder
+        Dim tr1Html As New System.Text.StringBuilder
+        Dim tr2Html As New System.Text.StringBuilder
+        Dim tfHtml As New System.Text.StringBuilder
         If objDocData.DocDetailList.Count > 0 Then
             btnDelete.Disabled = False
         Else
@@ -636,84 +636,84 @@ Public Class Inventory_RequestDocument
                     End If
                     If FirstRow > -1 Then
                         If rowStyle = 0 Then
-                            tr1JavaScript.Append("<tr class=""row1""" & controlColor & ">")
+                            tr1Html.Append("<tr class=""row1""" & controlColor & ">")
                             rowStyle = 1
                         Else
-                            tr1JavaScript.Append("<tr class=""row0""" & controlColor & ">")
+                            tr1Html.Append("<tr class=""row0""" & controlColor & ">")
                             rowStyle = 0
                         End If
-                        tr1JavaScript.Append("<td style=""text-align:center;"">" & i + 1 & "</td>")
-                        tr1JavaScript.Append("<td style=""text-align:center;""><input type=""checkbox"" id=""cb" & i & """ class=""chks_12"" name=""chk"" value=""" & objDocData.DocDetailList(i).DocDetailID & """></td>")
+                        tr1Html.Append("<td style=""text-align:center;"">" & i + 1 & "</td>")
+                        tr1Html.Append("<td style=""text-align:center;""><input type=""checkbox"" id=""cb" & i & """ class=""chks_12"" name=""chk"" value=""" & objDocData.DocDetailList(i).DocDetailID & """></td>")
 
                         If objDocData.DocumentStatus = 1 Then
-                            tr1JavaScript.Append("<td style=""text-align:left;""><a href=""RequestDocument.aspx?Action=3&ModeEdit=1&DocDetailID=" & objDocData.DocDetailList(i).DocDetailID & "&DocumentID=" & hdfDocumentID.Value & "&DocumentShopID=" & hdfDocumentShopID.Value & pms_url & """>" & Server.HtmlEncode(objDocData.DocDetailList(i).MaterialCode) & "</a></td>")
+                            tr1Html.Append("<td style=""text-align:left;""><a href=""RequestDocument.aspx?Action=3&ModeEdit=1&DocDetailID=" & objDocData.DocDetailList(i).DocDetailID & "&DocumentID=" & hdfDocumentID.Value & "&DocumentShopID=" & hdfDocumentShopID.Value & pms_url & """>" & Server.HtmlEncode(objDocData.DocDetailList(i).MaterialCode) & "</a></td>")
                         Else
-                            tr1JavaScript.Append("<td style=""text-align:left;"">" & Server.HtmlEncode(objDocData.DocDetailList(i).MaterialCode) & "</td>")
+                            tr1Html.Append("<td style=""text-align:left;"">" & Server.HtmlEncode(objDocData.DocDetailList(i).MaterialCode) & "</td>")
                         End If
-                        tr1JavaScript.Append(" <td style=""text-align:left;"">" & Server.HtmlEncode(objDocData.DocDetailList(i).MaterialName) & "</td>")
-                        tr1JavaScript.Append("<td style=""text-align:center;"">" & objDocData.DocDetailList(i).Amount.ToString(formatObject.MaterialQtyFormat, InvC) & "</td>")
-                        tr1JavaScript.Append("<td style=""text-align:left;"">" & objDocData.DocDetailList(i).UnitName & "</td>")
-                        tr1JavaScript.Append("<td></td>")
+                        tr1Html.Append(" <td style=""text-align:left;"">" & Server.HtmlEncode(objDocData.DocDetailList(i).MaterialName) & "</td>")
+                        tr1Html.Append("<td style=""text-align:center;"">" & objDocData.DocDetailList(i).Amount.ToString(formatObject.MaterialQtyFormat, InvC) & "</td>")
+                        tr1Html.Append("<td style=""text-align:left;"">" & objDocData.DocDetailList(i).UnitName & "</td>")
+                        tr1Html.Append("<td></td>")
 
 
-                        tr1JavaScript.Append("</tr>")
+                        tr1Html.Append("</tr>")
                     Else
                         If rowStyle = 0 Then
-                            tr2JavaScript.Append("<tr class=""row1""" & controlColor & ">")
+                            tr2Html.Append("<tr class=""row1""" & controlColor & ">")
                             rowStyle = 1
                         Else
-                            tr2JavaScript.Append("<tr class=""row0""" & controlColor & ">")
+                            tr2Html.Append("<tr class=""row0""" & controlColor & ">")
                             rowStyle = 0
                         End If
-                        tr2JavaScript.Append("<td style=""text-align:center;"">" & i + 1 & "</td>")
+                        tr2Html.Append("<td style=""text-align:center;"">" & i + 1 & "</td>")
 
-                        tr2JavaScript.Append("<td style=""text-align:center;""><input type=""checkbox"" id=""cb" & i & """ class=""chks_12"" name=""chk"" value=""" & objDocData.DocDetailList(i).DocDetailID & """></td>")
+                        tr2Html.Append("<td style=""text-align:center;""><input type=""checkbox"" id=""cb" & i & """ class=""chks_12"" name=""chk"" value=""" & objDocData.DocDetailList(i).DocDetailID & """></td>")
 
 
                         If objDocData.DocumentStatus = 1 Then
-                            tr2JavaScript.Append("<td style=""text-align:left;""><a href=""RequestDocument.aspx?Action=3&ModeEdit=1&DocDetailID=" & objDocData.DocDetailList(i).DocDetailID & "&DocumentID=" & hdfDocumentID.Value & "&DocumentShopID=" & hdfDocumentShopID.Value & pms_url & """>" & Server.HtmlEncode(objDocData.DocDetailList(i).MaterialCode) & "</a></td>")
+                            tr2Html.Append("<td style=""text-align:left;""><a href=""RequestDocument.aspx?Action=3&ModeEdit=1&DocDetailID=" & objDocData.DocDetailList(i).DocDetailID & "&DocumentID=" & hdfDocumentID.Value & "&DocumentShopID=" & hdfDocumentShopID.Value & pms_url & """>" & Server.HtmlEncode(objDocData.DocDetailList(i).MaterialCode) & "</a></td>")
                         Else
-                            tr2JavaScript.Append("<td style=""text-align:left;"">" & Server.HtmlEncode(objDocData.DocDetailList(i).MaterialCode) & "</td>")
+                            tr2Html.Append("<td style=""text-align:left;"">" & Server.HtmlEncode(objDocData.DocDetailList(i).MaterialCode) & "</td>")
                         End If
 
-                        tr2JavaScript.Append(" <td style=""text-align:left;"">" & Server.HtmlEncode(objDocData.DocDetailList(i).MaterialName) & "</td>")
-                        tr2JavaScript.Append("<td style=""text-align:center;"">" & objDocData.DocDetailList(i).Amount.ToString(formatObject.MaterialQtyFormat, InvC) & "</td>")
-                        tr2JavaScript.Append("<td style=""text-align:left;"">" & objDocData.DocDetailList(i).UnitName & "</td>")
-                        tr2JavaScript.Append("<td></td>")
+                        tr2Html.Append(" <td style=""text-align:left;"">" & Server.HtmlEncode(objDocData.DocDetailList(i).MaterialName) & "</td>")
+                        tr2Html.Append("<td style=""text-align:center;"">" & objDocData.DocDetailList(i).Amount.ToString(formatObject.MaterialQtyFormat, InvC) & "</td>")
+                        tr2Html.Append("<td style=""text-align:left;"">" & objDocData.DocDetailList(i).UnitName & "</td>")
+                        tr2Html.Append("<td></td>")
 
-                        tr2JavaScript.Append("</tr>")
+                        tr2Html.Append("</tr>")
                     End If
                 End If
             Next i
         End If
 
 
-        tfJavaScript.Append("<tfoot>")
-        tfJavaScript.Append("<tr style=""height:25px;"">")
-        tfJavaScript.Append("<td colspan=""7"">")
-        tfJavaScript.Append("<div class=""pagination"">")
+        tfHtml.Append("<tfoot>")
+        tfHtml.Append("<tr style=""height:25px;"">")
+        tfHtml.Append("<td colspan=""7"">")
+        tfHtml.Append("<div class=""pagination"">")
         If objDocData.InsertStaffID > 0 Then
-            tfJavaScript.Append("<span style=""font-weight : bold;"">Created by: </span><span>" & StaffInfo(objDocData.InsertStaffID) & "</span> &nbsp;&nbsp;")
+            tfHtml.Append("<span style=""font-weight : bold;"">Created by: </span><span>" & StaffInfo(objDocData.InsertStaffID) & "</span> &nbsp;&nbsp;")
         End If
         If objDocData.UpdateStaffID > 0 Then
-            tfJavaScript.Append("<span style=""font-weight : bold;"">Updated by: </span><span>" & StaffInfo(objDocData.UpdateStaffID) & "</span> &nbsp;&nbsp;")
+            tfHtml.Append("<span style=""font-weight : bold;"">Updated by: </span><span>" & StaffInfo(objDocData.UpdateStaffID) & "</span> &nbsp;&nbsp;")
         End If
         If objDocData.ApproveDocStaffID > 0 Then
-            tfJavaScript.Append("<span style=""font-weight : bold;"">Approve by: </span><span>" & StaffInfo(objDocData.ApproveDocStaffID) & "</span> &nbsp;&nbsp;")
+            tfHtml.Append("<span style=""font-weight : bold;"">Approve by: </span><span>" & StaffInfo(objDocData.ApproveDocStaffID) & "</span> &nbsp;&nbsp;")
         End If
         If objDocData.CancelStaffID > 0 Then
-            tfJavaScript.Append("<span style=""font-weight : bold;"">Cancel by: </span><span>" & StaffInfo(objDocData.CancelStaffID) & "</span> &nbsp;&nbsp;")
+            tfHtml.Append("<span style=""font-weight : bold;"">Cancel by: </span><span>" & StaffInfo(objDocData.CancelStaffID) & "</span> &nbsp;&nbsp;")
         End If
-        tfJavaScript.Append("</div>")
-        tfJavaScript.Append("</td>")
-        tfJavaScript.Append("</tr>")
-        tfJavaScript.Append("</tfoot>")
+        tfHtml.Append("</div>")
+        tfHtml.Append("</td>")
+        tfHtml.Append("</tr>")
+        tfHtml.Append("</tfoot>")
         If docData.DocumentStatus <> 1 Then
             trEdit.Style.Add("display", "none")
         End If
-        tr1.Text = tr1JavaScript.ToString()
-        tr2.Text = tr2JavaScript.ToString()
-        ft.Text = tfJavaScript.ToString()
+        tr1.Text = tr1Html.ToString()
+        tr2.Text = tr2Html.ToString()
+        ft.Text = tfHtml.ToString()
 
         '*** InitailMaterialfromAddDocDetailCock ***
 
